@@ -381,12 +381,8 @@ namespace N1_Updater
             // the Lorlanex Templates structure lives (including "Default Templates", "Installed Templates", etc.
             string sErr = "";
 
-            ModifyRegistry myRegistry = new ModifyRegistry();
-            myRegistry.BaseRegistryKey = Microsoft.Win32.Registry.CurrentUser;
-            myRegistry.SubKey = "SOFTWARE\\VB and VBA Program Settings\\Lorlanex\\Narrative Software";
-
-            // First, look for a "Lorlanex Templates" registry entry. That tells where the Lorlanex Templates folder lives.
-            string sPath = EmptyIfNull(myRegistry.Read("Lorlanex Templates"));
+            // First, look at the "Lorlanex Templates" setting that C_DbSetup found. That tells where the Lorlanex Templates folder lives.
+            string sPath = EmptyIfNull(DefaultTemplatePath);
             if (sPath.Length > 0)
             { // look for existing directories.
                 if (Directory.Exists(sPath))
