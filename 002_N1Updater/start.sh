@@ -9,7 +9,7 @@ run=/tmp/Lorlanex
 mkdir -p "$run/Program Files (x86)/Lorlanex" "$run/AppData/Microsoft/Word/STARTUP" "$run/AppData/Lorlanex" "$run/Templates" "$run/Data"
 cp -n "$here/DbSetup.dat" "$run/DbSetup.dat"
 python3 "$here/stubs/update_server.py" 8931 & server=$!
-trap 'kill $server' EXIT
+trap 'kill $server 2>/dev/null || true' EXIT
 x=; [ -n "$DISPLAY" ] || x="xvfb-run -a"
 env MONO_IOMAP=all http_proxy=http://127.0.0.1:8931/ XDG_CONFIG_HOME="$run/AppData" "ProgramFiles(x86)=$run/Program Files (x86)" \
   $x mono "$here/src/bin/Debug/net48/N1_Updater.exe"

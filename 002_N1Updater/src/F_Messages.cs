@@ -77,14 +77,14 @@ namespace N1_Updater
 
         private void btnCancel_Click(object sender, EventArgs e)
         {
-            this.Hide();
+            this.Close();
         }
 
 
         private void btnOK_Click(object sender, EventArgs e)
         {
             _bOkClicked = true;
-            this.Hide();
+            this.Close();
         }
 
         public enum eeMessage
