@@ -758,7 +758,7 @@ namespace N1_Updater
 
         /// <summary>
         /// Prompts a second time only when username or password is empty. Still empty after that
-        /// closes the form.
+        /// closes the form. The close is posted, so it happens once the form's message loop runs.
         /// </summary>
         private void F_N1Updater_Load(object sender, EventArgs e)
         {
@@ -775,14 +775,14 @@ namespace N1_Updater
             {
                 if (!frmDb.ShowForm(_dbSetupForm_InfoFromN1Engine, false))
                 {
-                    Close();
+                    BeginInvoke(new MethodInvoker(Close));
                 }
             }
 
             if (_dbSetupForm_InfoFromN1Engine.Username.Length == 0 || _dbSetupForm_InfoFromN1Engine.Password.Length == 0)
             {
                 MessageBox.Show("Credentials were not entered, so the program is being closed. Please try again later.");
-                Close();
+                BeginInvoke(new MethodInvoker(Close));
             }
 
 

@@ -33,9 +33,16 @@ namespace N1_Updater.Tests
             File.WriteAllLines(C_Harness.RUN + "DbSetup.dat", File.ReadAllLines(C_Harness.SETTINGS).Where(s => !s.StartsWith("Password:")));
             h.Answer = f => { if (f is F_GetDatabaseAndUser) C_Harness.Press(f, "btnCancel"); else f.DialogResult = DialogResult.OK; };
 
-            h.Open();
-            Application.DoEvents();
+            bool bHung = false;
+            Timer tmrGuard = new Timer { Interval = 15000 };
+            tmrGuard.Tick += (o, e) => { bHung = true; Application.ExitThread(); };
+            tmrGuard.Start();
 
+            h.frm = new F_N1Updater();
+            Application.Run(h.frm);
+            tmrGuard.Stop();
+
+            Assert.False(bHung);
             Assert.Equal(new[] { "Database and User", "Database and User",
                 "Credentials were not entered, so the program is being closed. Please try again later." }, h.lstDialogs);
             Assert.True(h.frm.IsDisposed);
