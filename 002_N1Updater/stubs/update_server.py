@@ -10,6 +10,6 @@ class UpdateHandler(http.server.SimpleHTTPRequestHandler):
 
 if __name__ == '__main__':
     port = int(sys.argv[1]) if len(sys.argv) > 1 else 8931
-    folder = sys.argv[2] if len(sys.argv) > 2 else os.path.join(os.path.dirname(os.path.abspath(__file__)), 'updates')
+    folder = os.path.join(os.path.dirname(os.path.abspath(__file__)), 'updates')
     handler = functools.partial(UpdateHandler, directory=folder)
     http.server.ThreadingHTTPServer(('127.0.0.1', port), handler).serve_forever()
