@@ -65,7 +65,7 @@ namespace N1_Updater
                         string sLine = objReader.ReadLine();
                         if (sLine.Length > 0)
                         {
-                            string[] f = sLine.Split(':');
+                            string[] f = sLine.Split(new char[] { ':' }, 2);
                             switch (f[0])
                             {
                                 case "Database":

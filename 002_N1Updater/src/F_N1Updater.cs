@@ -111,6 +111,7 @@ namespace N1_Updater
 
 
                     case eeSteps.CheckProgramFilesDirectory:
+                        timer.Enabled = false;
                         if (CheckProgramFilesDirectory())
                         {
                             _eNextStep = eeSteps.GetList;
@@ -188,6 +189,8 @@ namespace N1_Updater
                                 // the folder comparison fails, and the entry's bytes are counted
                                 // and the index advanced only once.
                                 swUpdate.DestFolder = PROGRAM_FILES;
+                                // The file is counted once, on its pass to PROGRAM_FILES.
+                                if (sMsg.EndsWith(SwUpdate.SUCCESS)) _nFilesThatHaveBeenUpdated--;
                             }
                             else
                             {
@@ -273,12 +276,15 @@ namespace N1_Updater
             }
             catch (Exception ex)
             {
+                timer.Enabled = false;
                 MessageBox.Show("Unhandled Exception in Go module: " + Environment.NewLine +
                                 "Processing Step: " + sLastStep + Environment.NewLine +
                                 ex.Message + Environment.NewLine + ex.StackTrace);
                 
                 // Sends the next tick to Finished, which closes connections and reports.
+                _bProblemFound = true;
                 _eNextStep = eeSteps.Finished;
+                timer.Enabled = true;
             }
 
         }

@@ -283,12 +283,14 @@ namespace N1_Updater
                         buttons: MessageBoxButtons.RetryCancel);
                     if (res == DialogResult.Cancel)
                     {
+                        myDL.Dispose();
                         return this.FileName + FAILURE;
                     }
 
                     bRetry = true;
                 }
             }
+            myDL.Dispose();
 
 
             // 3.  Delete the existing file with the right name, or "OfficeBusy"

@@ -190,6 +190,9 @@ namespace N1_Updater.Tests
             Assert.Contains("Permission Problem?", h.lstDialogs);
             Assert.False(File.Exists(C_Harness.PROGRAM_FILES + "N1Engine.xla"));
             Assert.True(h.frm.Enabled);
+            // Opening the help page fails without a browser; the run still ends in Finished.
+            Assert.StartsWith("Problems were encountered.", h.lstDialogs.Last());
+            Assert.Equal(Cursors.Default, h.frm.Cursor);
         }
     }
 }

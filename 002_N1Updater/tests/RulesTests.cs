@@ -77,6 +77,9 @@ namespace N1_Updater.Tests
                 new[] { dbSetup.ConnName, dbSetup.Username, dbSetup.Password, dbSetup.CommonHost, dbSetup.CommonUser, dbSetup.CommonPwd, dbSetup.DefaultTemplates, dbSetup.RegName });
             Assert.False(dbSetup.IsSqlServer);
 
+            File.AppendAllText(C_Harness.RUN + "DbSetup.dat", "Lorlanex Templates:C:\\Users\\Public\\Templates\\" + Environment.NewLine);
+            Assert.Equal("C:\\Users\\Public\\Templates\\", new C_DbSetup().DefaultTemplates);
+
             ModifyRegistry myRegistry = new ModifyRegistry { SubKey = "SOFTWARE\\VB and VBA Program Settings\\Lorlanex\\Narrative Software" };
             myRegistry.Write("Database", "FromRegistry");
             try
