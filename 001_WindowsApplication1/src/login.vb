@@ -41,7 +41,8 @@ Public Class login
 
         If e.KeyCode = 27 Then Me.Close()
         If e.KeyCode = 13 Then
-            If TextBox1.Text = "galaxis" Then
+            Dim jelszo() As String = Configuration.ConfigurationManager.AppSettings("jelszo").Split(":"c)
+            If Convert.ToBase64String(New Rfc2898DeriveBytes(TextBox1.Text, Convert.FromBase64String(jelszo(0)), 10000).GetBytes(20)) = jelszo(1) Then
                 Call mehet()
             Else
                 hang.Speak("Access denide!")

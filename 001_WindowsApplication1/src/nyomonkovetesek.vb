@@ -34,7 +34,7 @@ Public Class nyomonkovetesek
 
         searchString = "SELECT * FROM " & Form1.fomenu & "_valtozasa WHERE id = @id ORDER BY `ideje` DESC"
 
-        Dim conn As New MySqlConnection(Form1.connStr)
+        Using conn As New MySqlConnection(Form1.connStr)
         Dim cmd As New MySqlCommand(searchString, conn)
         cmd.Parameters.AddWithValue("@id", Form1.id_egyeb)
         MsgBox(searchString)
@@ -62,28 +62,23 @@ Public Class nyomonkovetesek
                    "{\*\generator Msftedit 5.41.21.2510;}\viewkind4\uc1\pard\sl240\slmult1\cf1\highlight2\b\f0\fs28 M\'f3dos\'edt\'e1s ideje:\tab\b0\i " & ideje & _
                    "\b\i0\par G\'e9p n\'e9ve:\tab\tab\b0\i " & gepnev & "\b\i0\par IP c\'edme:\tab\tab\b0\i " & ipcim & "\cf0\highlight0\b\i0\par \pard\sa200\sl276\slmult1\tab\i  \par\lang1033\b0\i0\f1\fs22\par}"
             RichTextBox1.Rtf = rtf1
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
 
             RichTextBox1.Rtf = adat
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
 
             RichTextBox1.Rtf = rtf2
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
         Loop
         Me.Text = erintettoke & "  módosításai"
         RichTextBox1.Rtf = RichTextBox2.Rtf
         RichTextBox2.Clear()
         reader.Close()
         conn.Close()
+        End Using
         RichTextBox1.Visible = True
         RichTextBox1.Focus()
 
@@ -104,7 +99,7 @@ Public Class nyomonkovetesek
 "SELECT sz.ideje, sz.szerverid,sz.adatid, sz.adat, sz.gepnev, sz.ipcim FROM `szerverek`.`szerveradatok_valtozasa` sz, szerverek.szerverek a WHERE a.szerver = @szerver and a.id = sz.szerverid and sz.adatid = @adatid ORDER BY sz.`ideje` DESC"
         End Select
 
-        Dim conn As New MySqlConnection(Form1.connStr)
+        Using conn As New MySqlConnection(Form1.connStr)
         Dim cmd As New MySqlCommand(searchString, conn)
         cmd.Parameters.AddWithValue("@szerver", Form1.szervernevnode)
         cmd.Parameters.AddWithValue("@adatid", Form1.valtozasszerver)
@@ -135,27 +130,22 @@ Public Class nyomonkovetesek
                    "{\*\generator Msftedit 5.41.21.2510;}\viewkind4\uc1\pard\sl240\slmult1\cf1\highlight2\b\f0\fs28 M\'f3dos\'edt\'e1s ideje:\tab\b0\i " & ideje & _
                    "\b\i0\par G\'e9p n\'e9ve:\tab\tab\b0\i " & gepnev & "\b\i0\par IP c\'edme:\tab\tab\b0\i " & ipcim & "\cf0\highlight0\b\i0\par \pard\sa200\sl276\slmult1\tab\i  \par\lang1033\b0\i0\f1\fs22\par}"
             RichTextBox1.Rtf = rtf1
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
 
             RichTextBox1.Rtf = adat
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
 
             RichTextBox1.Rtf = rtf2
-            Clipboard.SetText(RichTextBox1.Rtf, TextDataFormat.Rtf)
-            RichTextBox2.Paste()
+            RichTextBox2.SelectedRtf = RichTextBox1.Rtf
             RichTextBox1.Clear()
-            Clipboard.Clear()
         Loop
         RichTextBox1.Rtf = RichTextBox2.Rtf
         RichTextBox2.Clear()
         reader.Close()
         conn.Close()
+        End Using
         RichTextBox1.Visible = True
         RichTextBox1.Focus()
 

@@ -26,6 +26,9 @@ Public Class MelnezoTests
         Assert.False(Harness.Forms.login.Visible)
         Assert.True(Harness.Ablak(Of inditokepernyo)().Visible)
         Assert.Empty(h.Dialogs)
+        ' The settings hold only a salted hash of the password; the program holds no copy of it.
+        Dim latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
+        Assert.DoesNotContain(latin1.GetString(Text.Encoding.Unicode.GetBytes("galaxis")), IO.File.ReadAllText(GetType(login).Assembly.Location, latin1))
     End Sub
 
     <Fact>
