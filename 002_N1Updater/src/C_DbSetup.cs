@@ -48,7 +48,7 @@ namespace N1_Updater
 
             IsSqlServer = ("True" == myRegistry.Read("MSSQLVersion"));
 
-            Is64Bit = false;    // this is how the database interface handles it; not necessarily em>true</em>. 
+            Is64Bit = false;    // this is how the database interface handles it; not necessarily true. 
 
 
             if (ConnName.Length == 0)

@@ -173,10 +173,8 @@ namespace N1_Updater
                             SwUpdate swUpdate = _lstUpdates[_iNextUpdate];
                             sMsg = swUpdate.DoUpdateIfNeeded();
                             // A file counts as updated only when the message from DoUpdateIfNeeded
-                            // ends with this exact text. Rewording that message in SwUpdate
-                            // changes the final count and the "not all files were updated"
-                            // warning.
-                            if (sMsg.Substring(sMsg.Length - " successfully replaced.".Length) == " successfully replaced.")
+                            // ends with SwUpdate.SUCCESS.
+                            if (sMsg.Substring(sMsg.Length - SwUpdate.SUCCESS.Length) == SwUpdate.SUCCESS)
                             {
                                 _nFilesThatHaveBeenUpdated++;
                             }

@@ -226,8 +226,7 @@ namespace N1_Updater
                 return FileName + UP_TO_DATE;
             }
 
-            int nComp = 0;
-            if (nComp == string.Compare(FileName, "N1_Updater.exe", true))
+            if (string.Compare(FileName, "N1_Updater.exe", true) == 0)
             { // Case insensitive comparison for this.
                 return "DRARAVAN Updater will be updated in DRARAVAN Workbook. ";
             }
