@@ -39,8 +39,8 @@ Public Class login
     Private Sub TextBox1_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
         Dim hang = CreateObject("SAPI.spvoice")
 
-        If e.KeyCode = 27 Then Me.Close()
-        If e.KeyCode = 13 Then
+        If e.KeyCode = Keys.Escape Then Me.Close()
+        If e.KeyCode = Keys.Enter Then
             Dim jelszo() As String = Configuration.ConfigurationManager.AppSettings("jelszo").Split(":"c)
             If Convert.ToBase64String(New Rfc2898DeriveBytes(TextBox1.Text, Convert.FromBase64String(jelszo(0)), 10000).GetBytes(20)) = jelszo(1) Then
                 Call mehet()
