@@ -172,26 +172,23 @@ namespace N1_Updater
                         {
                             SwUpdate swUpdate = _lstUpdates[_iNextUpdate];
                             sMsg = swUpdate.DoUpdateIfNeeded();
-                            // A file counts as updated only when the message from DoUpdateIfNeeded
-                            // ends with SwUpdate.SUCCESS.
-                            if (sMsg.Substring(sMsg.Length - SwUpdate.SUCCESS.Length) == SwUpdate.SUCCESS)
-                            {
-                                _nFilesThatHaveBeenUpdated++;
-                            }
-                            
                             //Copy file for Normal to outer folders
                             if (string.Compare(swUpdate.FileName, "N1Code.dot", true) == 0 && 0 != string.Compare(swUpdate.DestFolder, PROGRAM_FILES, true))
                             {
                                 // _iNextUpdate is not advanced here, so the next tick processes
                                 // this same entry again, now aimed at PROGRAM_FILES. On that pass
-                                // the folder comparison fails, and the entry's bytes are counted
-                                // and the index advanced only once.
+                                // the folder comparison fails, and the entry is counted, its bytes
+                                // added and the index advanced only once.
                                 swUpdate.DestFolder = PROGRAM_FILES;
-                                // The file is counted once, on its pass to PROGRAM_FILES.
-                                if (sMsg.EndsWith(SwUpdate.SUCCESS)) _nFilesThatHaveBeenUpdated--;
                             }
                             else
                             {
+                                // A file counts as updated only when the message from DoUpdateIfNeeded
+                                // ends with SwUpdate.SUCCESS.
+                                if (sMsg.Substring(sMsg.Length - SwUpdate.SUCCESS.Length) == SwUpdate.SUCCESS)
+                                {
+                                    _nFilesThatHaveBeenUpdated++;
+                                }
                                 _iBytesDownloadedSoFar += swUpdate.FileSize;
                                 // Updating covers 25..100 of the bar, in proportion to bytes.
                                 // Example: 500,000 of 2,000,000 bytes gives 25 + (int)18.75 = 43.
